@@ -9,7 +9,7 @@ Public Class Form1
     Public displaydata As String
     Public Channel As String
 
-    Public Declare Function TelsatorInit Lib "TelsatorDevice1Ch.dll" (ByRef DevicePath As String, ByVal Voltage As Integer) As Integer
+    Public Declare Function TelsatorInit Lib "TelsatorDevice1Ch.dll" (ByVal DevicePath As String, ByVal Voltage As Integer) As Integer
     Public Declare Function TelsatorDecode Lib "TelsatorDevice1Ch.dll" (ByVal TelsatorIndex As Integer, ByVal DataBuffer() As Byte, ByVal EventBuffer() As Byte) As Integer
     Public Declare Sub TelsatorClose Lib "TelsatorDevice1Ch.dll" (ByVal TelsatorIndex As Integer)
     Public Declare Function TelsatorReadFile Lib "TelsatorDevice1Ch.dll" (ByVal TelsatorIndex As Byte, ByVal WhichFile As Byte, ByVal buffer() As Byte, ByVal BufferSize As Long) As Long
@@ -29,7 +29,7 @@ Public Class Form1
     Const DATA_FILE As Integer = 0
     Const STATUS_FILE As Integer = 1
 
-    Dim FileIndex As Byte
+    Dim FileIndex As Integer
     Dim Status(512) As Byte
     Dim STAPath As String, DATPath As String
 
@@ -49,6 +49,7 @@ Public Class Form1
             Button1.Enabled = False
             Timer1.Enabled = True
             mythread = New Thread(AddressOf thread)
+            mythread.IsBackground = True
             mythread.Start()
             RichTextBox1.Text = "检测到录音盒！" & vbNewLine
         End If
@@ -134,7 +135,7 @@ Public Class Form1
         ticks = BitConverter.ToInt64(d8, 0)
         ticks /= 1000
         Dim Minute, seconds As Integer
-        Minute = CInt(ticks / 60)
+        Minute = CInt(ticks \ 60)
         seconds = CInt(ticks Mod 60)
         statustime = Minute.ToString & ":" & seconds.ToString
         statusstr = Status(8).ToString
@@ -278,7 +279,7 @@ Public Class Form1
     End Function
     Sub SaveData(ByVal data() As Byte)
         ' Recording starts when byte 1 exceeds 10. It stops after more than 100 consecutive blocks
-        ' below 10. A value of exactly 10 neither counts toward stopping nor resets the count.
+        ' below 10. A value of exactly 10 does not start recording, and it resets the count.
         If Not IsRecording And (data(1)) > 10 Then
             IsRecording = True
         End If
@@ -319,6 +320,7 @@ Public Class Form1
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         StatusStrip1.Items(0).Text = "设备时间:  " + statustime
         StatusStrip1.Items(1).Text = "通道线路电压:  " + statusstr
+        Label4.Visible = IsRecording
         If displaydata <> "" Then
             RichTextBox1.Text += displaydata
             displaydata = ""
