@@ -49,31 +49,30 @@ Public Class Form1
             Button1.Enabled = False
             Timer1.Enabled = True
             mythread = New Thread(AddressOf thread)
-            mythread.IsBackground = True
             mythread.Start()
             RichTextBox1.Text = "检测到录音盒！" & vbNewLine
         End If
     End Sub
     Sub thread()
         Const len = 512
-        Dim num As Integer, eventbuffer(256) As Byte, databuffer(len) As Byte, subbuffer(len) As Byte
+        Dim num As Integer, eventbuffer(256) As Byte, databuffer(len) As Byte, subbuffer(len) As Byte, playbuffer(len) As Byte
         Dim b1 As Integer
         Dim time As Integer = 0
         Dim streamPos As Long
-        Do While True
+        Do While Not IsDisposed
             time += 1
             ReadData(databuffer)
             If dialing Then  '写入播放
                 If PlayEvent = 1 Then
                     streamPos = PlayNumberStream.Position
-                    b1 = PlayNumberStream.Read(databuffer, 0, 512)
+                    b1 = PlayNumberStream.Read(playbuffer, 0, 512)
                 ElseIf PlayEvent = 2 Then
                     streamPos = PlayAudioStream.Position
-                    b1 = PlayAudioStream.Read(databuffer, 0, 512)
+                    b1 = PlayAudioStream.Read(playbuffer, 0, 512)
                 End If
                 ' A False return means the device did not take the block, so the stream goes back
                 ' to where this read began and the same 512 bytes are offered on the next pass.
-                If PlayData(databuffer) = 0 Then  '没写入则还原指针
+                If PlayData(playbuffer) = 0 Then  '没写入则还原指针
                     If PlayEvent = 1 Then
                         PlayNumberStream.Position = streamPos
                     ElseIf PlayEvent = 2 Then
@@ -84,6 +83,7 @@ Public Class Form1
                     ' returned no bytes.
                     If b1 = 0 Then
                         dialing = False
+                        If PlayEvent = 2 Then PlayAudioStream.Close()
                         PlayEvent = 0
                     End If
                 End If
@@ -107,8 +107,9 @@ Public Class Form1
             ' time starts at 0, so status is read on the first pass and then every tenth.
             If time Mod 10 = 1 Then ReportStatus()
         Loop
-        STAHandle.Close()
-        DATHandle.Close()
+        STAHandle?.Close()
+        DATHandle?.Close()
+        TelsatorClose(FileIndex)
 
     End Sub
     Function ReadData(ByVal data() As Byte) As Long
@@ -133,7 +134,7 @@ Public Class Form1
         Next
         Dim ticks As Long
         ticks = BitConverter.ToInt64(d8, 0)
-        ticks /= 1000
+        ticks \= 1000
         Dim Minute, seconds As Integer
         Minute = CInt(ticks \ 60)
         seconds = CInt(ticks Mod 60)
@@ -155,8 +156,8 @@ Public Class Form1
         Dim f1, f2 As Integer
         Dim tdata(1000) As Byte
         Dim silence(500) As Byte
-        ' Any other character leaves f1 and f2 at 0, so every sample is 128+64+83 and clamps to
-        ' 255. This includes the space and '-' that AllNumber accepts.
+        ' Any other character leaves f1 and f2 at 0 and the amplitudes at 0, so its 1000 samples
+        ' stay at 128, a pause. This includes the space and '-' that AllNumber accepts.
         Select Case KeyValue
             Case "1"c
                 f1 = 697 : f2 = 1209
@@ -194,7 +195,7 @@ Public Class Form1
         Dim amp1 As Integer, amp2 As Integer
         Dim Omega1, Omega2 As Double
         Dim v As Integer
-        amp1 = 64 : amp2 = 83
+        If f1 > 0 Then amp1 = 64 : amp2 = 83
         ' 8000 samples per second is assumed. For 697 Hz the step is 2π·697/8000 ≈ 0.547 rad per
         ' sample. The 1000 tone samples last 125 ms and the 500 silent ones 62.5 ms.
         Omega1 = 2 * Math.PI * f1 / 8000
@@ -233,9 +234,10 @@ Public Class Form1
                 PlayNumberStream.Seek(0, SeekOrigin.Begin)
                 PlayEvent = 1
             Else
-                ' The file's bytes are played as read, with no header parsing. FileMode.Open
-                ' throws if the file does not exist.
-                PlayAudioStream = New FileStream(PhoneOrFile, FileMode.Open)
+                ' The file's bytes are played as read, with no header parsing. A file that does
+                ' not exist queues nothing, and 0 is returned.
+                If Not File.Exists(PhoneOrFile) Then Return 0
+                PlayAudioStream = New FileStream(PhoneOrFile, FileMode.Open, FileAccess.Read)
                 PlayAudioStream.Seek(0, SeekOrigin.Begin)
                 PlayEvent = 2
             End If

@@ -38,6 +38,13 @@ int TelsatorInit(const char *path, int voltage)
     return 0;
 }
 
+void TelsatorClose(int index)
+{
+    if (line) fclose(line);
+    if (play) fclose(play);
+    line = play = NULL;
+}
+
 /* whichFile 0 is the data file (the line, 8000 bytes a second), 1 the status file. */
 int64_t TelsatorReadFile(uint8_t index, uint8_t whichFile, uint8_t *buffer, int64_t size)
 {

@@ -13,11 +13,8 @@ Public Class Form1Tests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If form.mythread IsNot Nothing Then
-            form.mythread.Abort()
-            form.mythread.Join()
-        End If
         form.Close()
+        If form.mythread IsNot Nothing AndAlso Not form.mythread.Join(5000) Then form.mythread.Abort()
         Directory.Delete(drive, True)
     End Sub
 
@@ -115,8 +112,10 @@ Public Class Form1Tests
         Assert.True(Find(Of Panel)("Panel1").Visible)
         Assert.False(Find(Of Button)("Button1").Enabled)
         Assert.StartsWith("检测到录音盒！", Log())
-        ' The reader thread runs, and closing the window still ends the program.
-        Assert.True(form.mythread.IsAlive AndAlso form.mythread.IsBackground)
+        ' The reader thread runs until the window closes.
+        Assert.True(form.mythread.IsAlive)
+        form.Close()
+        Assert.True(form.mythread.Join(5000))
     End Sub
 
     <Fact>
@@ -132,14 +131,19 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub StatusBarShowsDeviceTimeAndLineVoltage()
+        Dim clock = Diagnostics.Stopwatch.StartNew(), ahead = False
         Connect()
         Dim strip = Find(Of StatusStrip)("StatusStrip1")
         Dim seconds = Function()
                           Dim m = Text.RegularExpressions.Regex.Match(strip.Items(0).Text, "(\d+):(\d+)$")
-                          Return If(m.Success, CInt(m.Groups(1).Value) * 60 + CInt(m.Groups(2).Value), -1)
+                          Dim shown = If(m.Success, CInt(m.Groups(1).Value) * 60 + CInt(m.Groups(2).Value), -1)
+                          ahead = ahead OrElse shown > clock.Elapsed.TotalSeconds
+                          Return shown
                       End Function
-        ' Half a minute on, the box's clock still reads 0 whole minutes.
+        ' Half a minute on, the box's clock still reads 0 whole minutes, and whole seconds are
+        ' never shown before they have passed.
         Assert.True(WaitFor(Function() seconds() >= 31, 40))
+        Assert.False(ahead)
         Assert.Matches("^设备时间:  0:3\d$", strip.Items(0).Text)
         Assert.Equal("通道线路电压:  48", strip.Items(1).Text)
     End Sub
@@ -182,9 +186,11 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub DialPlaysTheTonesOfTheDigits()
-        Connect()
+        ' The line rings while the tones play, and the ring is still logged.
+        Connect(Idle(3), Block(0, "5"c))
         HookAndPlay("19")
         Assert.True(WaitFor(Function() Played().Length >= 3000))
+        Assert.True(WaitFor(Function() Log().Contains("振铃 ")))
         Dim sound = Played()
         Assert.True(Tone(sound, 0, 697, 1209))
         Assert.All(sound.Skip(1000).Take(500), Sub(b) Assert.Equal(64, b))
@@ -207,7 +213,10 @@ Public Class Form1Tests
         Dim name = Path.Combine(drive, "hello.wav")
         File.WriteAllBytes(name, sound)
         Connect()
-        HookAndPlay(name)
+        ' A name that is neither a number nor a file plays nothing.
+        HookAndPlay(name & ".missing")
+        Find(Of TextBox)("TextBox1").Text = name
+        Find(Of Button)("Button2").PerformClick()
         Assert.True(WaitFor(Function() Played().Length >= 1500))
         Assert.Equal(sound.Select(Function(b) CByte(Math.Min(255, b + 64))), Played().Take(1500))
     End Sub
