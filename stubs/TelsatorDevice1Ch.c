@@ -21,14 +21,20 @@ static int64_t milliseconds(void)
     return (int64_t)(now.tv_sec - started.tv_sec) * 1000 + (now.tv_nsec - started.tv_nsec) / 1000000;
 }
 
+void TelsatorClose(int index)
+{
+    if (line) fclose(line);
+    if (play) fclose(play);
+    line = play = NULL;
+}
+
 int TelsatorInit(const char *path, int voltage)
 {
     struct stat folder;
     char name[4096];
     if (path == NULL || stat(path, &folder) != 0 || !S_ISDIR(folder.st_mode))
         return -1;
-    if (line) fclose(line);
-    if (play) fclose(play);
+    TelsatorClose(0);
     snprintf(name, sizeof name, "%s/line.dat", path);
     line = fopen(name, "rb");
     snprintf(name, sizeof name, "%s/play.dat", path);
@@ -36,13 +42,6 @@ int TelsatorInit(const char *path, int voltage)
     offhook = 0;
     clock_gettime(CLOCK_MONOTONIC, &started);
     return 0;
-}
-
-void TelsatorClose(int index)
-{
-    if (line) fclose(line);
-    if (play) fclose(play);
-    line = play = NULL;
 }
 
 /* whichFile 0 is the data file (the line, 8000 bytes a second), 1 the status file. */
