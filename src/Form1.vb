@@ -37,7 +37,7 @@ Public Class Form1
     Dim IsRecording As Boolean
     Dim PlayEvent As Integer
     Dim HalfToWrite As Integer
-    Dim Time1 As Long
+    Dim QuietBlocks As Long
     Public mythread As Thread
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         FileIndex = TelsatorInit(TextBox2.Text, 200)
@@ -48,15 +48,15 @@ Public Class Form1
             Panel1.Visible = True
             Button1.Enabled = False
             Timer1.Enabled = True
-            mythread = New Thread(AddressOf thread)
+            mythread = New Thread(AddressOf ReaderLoop)
             mythread.Start()
             RichTextBox1.Text = "检测到录音盒！" & vbNewLine
         End If
     End Sub
-    Sub thread()
+    Sub ReaderLoop()
         Const len = 512
         Dim num As Integer, eventbuffer(256) As Byte, databuffer(len) As Byte, subbuffer(len) As Byte, playbuffer(len) As Byte
-        Dim b1 As Integer
+        Dim bytesRead As Integer
         Dim time As Integer = 0
         Dim streamPos As Long
         Do While Not IsDisposed
@@ -65,10 +65,10 @@ Public Class Form1
             If dialing Then  '写入播放
                 If PlayEvent = 1 Then
                     streamPos = PlayNumberStream.Position
-                    b1 = PlayNumberStream.Read(playbuffer, 0, 512)
+                    bytesRead = PlayNumberStream.Read(playbuffer, 0, 512)
                 ElseIf PlayEvent = 2 Then
                     streamPos = PlayAudioStream.Position
-                    b1 = PlayAudioStream.Read(playbuffer, 0, 512)
+                    bytesRead = PlayAudioStream.Read(playbuffer, 0, 512)
                 End If
                 ' A False return means the device did not take the block, so the stream goes back
                 ' to where this read began and the same 512 bytes are offered on the next pass.
@@ -81,7 +81,7 @@ Public Class Form1
                 Else
                     ' Playback ends only after an accepted write on a pass where the stream
                     ' returned no bytes.
-                    If b1 = 0 Then
+                    If bytesRead = 0 Then
                         dialing = False
                         If PlayEvent = 2 Then PlayAudioStream.Close()
                         PlayEvent = 0
@@ -125,15 +125,15 @@ Public Class Form1
         WriteStatus = TelsatorWriteFile(FileIndex, STATUS_FILE, data, 512)
     End Function
     Sub ReportStatus()
-        Dim d8(8) As Byte, i As Integer
+        Dim tickBytes(8) As Byte, i As Integer
         ReadStatus(Status)
         For i = 0 To 7
             ' Bytes 112–119 form a 64-bit count. It is divided by 1000 before minutes and seconds
             ' are split off.
-            d8(i) = Status(112 + i)
+            tickBytes(i) = Status(112 + i)
         Next
         Dim ticks As Long
-        ticks = BitConverter.ToInt64(d8, 0)
+        ticks = BitConverter.ToInt64(tickBytes, 0)
         ticks \= 1000
         Dim Minute, seconds As Integer
         Minute = CInt(ticks \ 60)
@@ -287,10 +287,10 @@ Public Class Form1
         End If
         If IsRecording Then
             If data(1) < 10 Then
-                Time1 += 1
-                If Time1 > 100 Then IsRecording = False
+                QuietBlocks += 1
+                If QuietBlocks > 100 Then IsRecording = False
             Else
-                Time1 = 0
+                QuietBlocks = 0
             End If
         End If
     End Sub
