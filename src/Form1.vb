@@ -65,10 +65,10 @@ Public Class Form1
             If dialing Then  '写入播放
                 If PlayEvent = 1 Then
                     streamPos = PlayNumberStream.Position
-                    bytesRead = PlayNumberStream.Read(playbuffer, 0, 512)
+                    bytesRead = PlayNumberStream.Read(playbuffer, 0, len)
                 ElseIf PlayEvent = 2 Then
                     streamPos = PlayAudioStream.Position
-                    bytesRead = PlayAudioStream.Read(playbuffer, 0, 512)
+                    bytesRead = PlayAudioStream.Read(playbuffer, 0, len)
                 End If
                 ' A False return means the device did not take the block, so the stream goes back
                 ' to where this read began and the same 512 bytes are offered on the next pass.
@@ -91,7 +91,7 @@ Public Class Form1
             Dim i As Integer, j As Integer
             ' The 512-byte read holds eight 64-byte blocks. Only blocks whose first byte is 0 are
             ' shown, passed to SaveData and decoded.
-            For i = 0 To 511 Step 64
+            For i = 0 To len - 1 Step 64
                 If databuffer(i) = 0 Then
                     For j = 0 To 63
                         subbuffer(j) = databuffer(i + j)
@@ -282,7 +282,7 @@ Public Class Form1
     Sub SaveData(ByVal data() As Byte)
         ' Recording starts when byte 1 exceeds 10. It stops after more than 100 consecutive blocks
         ' below 10. A value of exactly 10 does not start recording, and it resets the count.
-        If Not IsRecording And (data(1)) > 10 Then
+        If Not IsRecording And data(1) > 10 Then
             IsRecording = True
         End If
         If IsRecording Then
